@@ -165,6 +165,8 @@ Public Class frmMain
             frmProgress.Close()
             Me.Hide()
             MsgBox(My.Resources.Localizable.FaxDispatchedSuccessfully, MsgBoxStyle.Information + MsgBoxStyle.OkOnly, My.Resources.Localizable.ApplicationTitle)
+            ' Mono ignores Close() on a disabled form; deliverButton_Click disabled it.
+            Me.Enabled = True
             Me.Close()
         End If
     End Sub
@@ -174,6 +176,7 @@ Public Class frmMain
             BeginInvoke(New simpleDelegate(AddressOf progressCanceled))
         Else
             MsgBox(My.Resources.Localizable.FaxDispatchCancelled, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, My.Resources.Localizable.ApplicationTitle)
+            Me.Enabled = True
             Me.Close()
         End If
     End Sub
