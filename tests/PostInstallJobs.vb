@@ -1,0 +1,59 @@
+Imports FaxprinterPostInstall
+Imports Microsoft.Win32
+
+' FaxprinterPostInstall's jobs (P1 to P4 of JOBS.md), run through modMain in this process. WMI is the
+' stand-in's printer list; the registry is Mono's own.
+Public Class PostInstallJobs
+
+    Private Const Uninstall As String = "Software\Microsoft\Windows\CurrentVersion\Uninstall"
+    Private ReadOnly printers As String = Path.GetTempFileName()
+
+    Sub New()
+        Registry.LocalMachine.CreateSubKey(Uninstall).Close()
+        Environment.SetEnvironmentVariable("WMI_PRINTERS", printers)
+    End Sub
+
+    ' Runs the program's steps with no arguments, as the installer does, and returns the message boxes.
+    Private Function Run(ByVal main As Action(Of String())) As String()
+        Driver.log = Path.GetTempFileName()
+        Using Driver.Watch()
+            main(New String() {})
+        End Using
+        Return File.ReadAllLines(Driver.log)
+    End Function
+
+    <Fact> Public Sub P1_RemovesExactlyTheOldFaxPrinters()
+        File.WriteAllLines(printers, {"Alvilio Fax-Drucker", "alvilio faxdrucker", "Laser", "Alvilio Faxdrucker"})
+        Assert.Empty(Run(AddressOf modMain.Main))
+        Assert.Equal({"alvilio faxdrucker", "Laser"}, File.ReadAllLines(printers))
+    End Sub
+
+    <Fact> Public Sub P1_AFailingQueryIsShownAndTheOtherStepsRun()
+        File.Delete(printers)
+        Registry.LocalMachine.CreateSubKey(Uninstall & "\FaxOld").SetValue("URLInfoAbout", "http://www.printvendor.example")
+        Assert.Equal({"BOX Could not find file """ & printers & """"}, Run(AddressOf modMain.Main))
+        Assert.Null(Registry.LocalMachine.OpenSubKey(Uninstall & "\FaxOld"))
+    End Sub
+
+    <Fact> Public Sub P2_CopiesTheNewProgramOverTheOld()
+        Dim folder As String = Path.GetDirectoryName(If(Reflection.Assembly.GetEntryAssembly(), GetType(modMain).Assembly).Location)
+        File.WriteAllText(Path.Combine(folder, "new-gui.exe"), "new")
+        File.WriteAllText(Path.Combine(folder, "gui.exe"), "old")
+        Run(AddressOf modMain.Main)
+        Assert.Equal("new", File.ReadAllText(Path.Combine(folder, "gui.exe")))
+    End Sub
+
+    <Fact> Public Sub P3_RemovesTheVendorsUninstallEntriesOnly()
+        Registry.LocalMachine.CreateSubKey(Uninstall & "\FaxOld").SetValue("URLInfoAbout", "http://www.printvendor.example")
+        Registry.LocalMachine.CreateSubKey(Uninstall & "\Other").SetValue("URLInfoAbout", "http://www.other.example")
+        Run(AddressOf modMain.Main)
+        Assert.Null(Registry.LocalMachine.OpenSubKey(Uninstall & "\FaxOld"))
+        Assert.NotNull(Registry.LocalMachine.OpenSubKey(Uninstall & "\Other"))
+        Registry.LocalMachine.DeleteSubKey(Uninstall & "\Other")
+    End Sub
+
+    <Fact> Public Sub P4_AnElevatedRunDoesNoWork()
+        Assert.Equal({"BOX Doing no work, because an argument was specified, so we assume that we are elevated.", "BOX -E"},
+                     Run(Sub(args) modMain.ElevateUnlessElevated({"-E"})))
+    End Sub
+End Class
