@@ -29,22 +29,29 @@ Public Module FaxService
         Dim listener As New TcpListener(IPAddress.Loopback, CInt(args(0)))
         listener.Start()
         Do
-            Using client As TcpClient = listener.AcceptTcpClient(), stream As NetworkStream = client.GetStream()
-                Try
-                    Serve(stream)
-                Catch ex As Exception
-                    Console.Error.WriteLine(ex.Message)
-                End Try
-            End Using
+            Dim client As TcpClient = listener.AcceptTcpClient()
+            Call New Threading.Thread(Sub() Converse(client)).Start()
         Loop
     End Sub
 
-    ' Answers one request and closes the connection.
-    Private Sub Serve(ByVal stream As NetworkStream)
+    ' Answers the requests of one connection, kept alive until the client closes it.
+    Private Sub Converse(ByVal connection As TcpClient)
+        Using client As TcpClient = connection, stream As NetworkStream = client.GetStream()
+            Try
+                Do While Serve(stream)
+                Loop
+            Catch ex As Exception
+                Console.Error.WriteLine(ex.Message)
+            End Try
+        End Using
+    End Sub
+
+    ' Answers one request; False when the client has closed the connection.
+    Private Function Serve(ByVal stream As NetworkStream) As Boolean
         Dim header As New StringBuilder()
         Do Until header.ToString().EndsWith(vbCrLf & vbCrLf)
             Dim b As Integer = stream.ReadByte()
-            If b < 0 Then Exit Sub
+            If b < 0 Then Return False
             header.Append(ChrW(b))
         Loop
         Dim lines As String() = header.ToString().Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
@@ -60,23 +67,23 @@ Public Module FaxService
         Loop
 
         Dim requestPath As String = If(target.StartsWith("/"), target, New Uri(target).AbsolutePath)
-        If requestPath = "/reports.xml" Then
-            File.WriteAllBytes(NextFile("reports", "report", ".xml"), body)
-            Reply(stream, "201 Created", "")
-        ElseIf requestPath = endpoint Then
-            Dim response As XDocument
-            SyncLock uploads
-                response = Dispatch(XDocument.Parse(Encoding.UTF8.GetString(body)))
-            End SyncLock
-            Reply(stream, "200 OK", response.Declaration.ToString() & response.ToString())
-        Else
-            Reply(stream, "404 Not Found", "")
-        End If
-    End Sub
+        SyncLock uploads
+            If requestPath = "/reports.xml" Then
+                File.WriteAllBytes(NextFile("reports", "report", ".xml"), body)
+                Reply(stream, "201 Created", "")
+            ElseIf requestPath = endpoint Then
+                Dim response As XDocument = Dispatch(XDocument.Parse(Encoding.UTF8.GetString(body)))
+                Reply(stream, "200 OK", response.Declaration.ToString() & response.ToString())
+            Else
+                Reply(stream, "404 Not Found", "")
+            End If
+        End SyncLock
+        Return True
+    End Function
 
     Private Sub Reply(ByVal stream As NetworkStream, ByVal status As String, ByVal body As String)
         Dim bytes As Byte() = Encoding.UTF8.GetBytes("HTTP/1.1 " & status & vbCrLf & "Content-Type: text/xml" & vbCrLf &
-            "Content-Length: " & Encoding.UTF8.GetByteCount(body) & vbCrLf & "Connection: close" & vbCrLf & vbCrLf & body)
+            "Content-Length: " & Encoding.UTF8.GetByteCount(body) & vbCrLf & vbCrLf & body)
         stream.Write(bytes, 0, bytes.Length)
     End Sub
 
