@@ -62,8 +62,14 @@ Module Driver
             If form.Name = "frmMain" Then ReportMain(form)
             Report("STEP " & steps(0))
             steps.RemoveAt(0)
+            ' From a timer of its own, so that what the step raises reaches the program as a click's would.
             acting = True
-            form.BeginInvoke(New Action(Sub() Act(form, words)))
+            Dim once As New Timer With {.Interval = 1}
+            AddHandler once.Tick, Sub()
+                                      once.Dispose()
+                                      Act(form, words)
+                                  End Sub
+            once.Start()
         ElseIf steps.Count = 0 And form.Name = "frmMain" And form.Enabled Then
             ReportMain(form)
             form.Close()
