@@ -56,7 +56,7 @@ Module Driver
         If form.GetType().Name = "MessageBoxForm" Then
             Report("BOX " & form.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form))
             form.Close()
-        ElseIf steps.Count > 0 AndAlso steps(0).StartsWith(form.Name & ":") Then
+        ElseIf steps.Count > 0 AndAlso steps(0).StartsWith(form.Name & ":") AndAlso Ready(form) Then
             Dim words As String() = steps(0).Split(":"c)
             If form.Name = "loginForm" Then Report("LOGIN " & Find(form, "prompt").Text)
             If form.Name = "frmMain" Then ReportMain(form)
@@ -75,6 +75,11 @@ Module Driver
             form.Close()
         End If
     End Sub
+
+    ' The progress window is worked once the upload shows progress, as a user would see it.
+    Private Function Ready(ByVal form As Form) As Boolean
+        Return form.Name <> "frmProgress" OrElse CType(Find(form, "progressBar"), ProgressBar).Value > 0
+    End Function
 
     Private Sub ReportMain(ByVal form As Form)
         Report("MAIN " & Find(form, "label").Text & "|" & String.Join(",", CType(Find(form, "recipientBox"), ComboBox).Items.Cast(Of Object)()))
