@@ -115,8 +115,9 @@ Public Class FaxprinterJobs
     End Sub
 
     <Fact> Public Sub F7_ChangingSignInDataRestartsIntoTheSignIn()
-        Dim log As String() = Run(PostScriptFile(1), "frmMain:menu:AnmeldedatenÄndernToolStripMenuItem;loginForm:cancel", runs:=2)
-        Assert.Equal({"START", "MAIN", "STEP", "EXIT", "START", "LOGIN Bitte melden Sie sich mit Ihren Zugangsdaten an.", "STEP", "BOX", "EXIT"},
+        ' After the sign-in the restarted program goes on with the same print job.
+        Dim log As String() = Run(PostScriptFile(1), "frmMain:menu:AnmeldedatenÄndernToolStripMenuItem;loginForm:ok:anna:geheim", runs:=2)
+        Assert.Equal({"START", "MAIN", "STEP", "EXIT", "START", "LOGIN Bitte melden Sie sich mit Ihren Zugangsdaten an.", "STEP", "MAIN", "EXIT"},
                      log.Select(Function(line) If(line.StartsWith("LOGIN"), line, line.Split(" "c)(0))))
     End Sub
 

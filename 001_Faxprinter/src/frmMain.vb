@@ -275,6 +275,8 @@ Public Class frmMain
         My.Settings.PasswordMd5 = ""
         My.Settings.Save()
 
+        ' The restarted program opens the same print job: this one must not delete it at shutdown.
+        My.Application.managedFiles.Clear()
         Application.Restart()
     End Sub
 End Class
