@@ -76,9 +76,9 @@ Module Driver
         End If
     End Sub
 
-    ' The progress window is worked once the upload shows progress, as a user would see it.
+    ' The progress window is worked once a part of the upload has gone, past the 5 % it starts at.
     Private Function Ready(ByVal form As Form) As Boolean
-        Return form.Name <> "frmProgress" OrElse CType(Find(form, "progressBar"), ProgressBar).Value > 0
+        Return form.Name <> "frmProgress" OrElse CType(Find(form, "progressBar"), ProgressBar).Value > 5
     End Function
 
     Private Sub ReportMain(ByVal form As Form)

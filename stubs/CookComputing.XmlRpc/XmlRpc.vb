@@ -71,17 +71,19 @@ Public Class XmlRpcClientProtocol
         request.Method = "POST"
         request.ContentType = "text/xml"
         request.UserAgent = UserAgent
-        Using writer As New IO.StreamWriter(request.GetRequestStream())
-            methodCall.Save(writer)
-        End Using
-
-        Dim response As XDocument
+        Dim response As XDocument = Nothing
         Try
+            Using writer As New IO.StreamWriter(request.GetRequestStream())
+                methodCall.Save(writer)
+            End Using
             Using webResponse As WebResponse = request.GetResponse()
                 response = XDocument.Load(webResponse.GetResponseStream())
             End Using
         Catch ex As WebException When TypeOf ex.Response Is HttpWebResponse
             Throw New XmlRpcServerException(CType(ex.Response, HttpWebResponse).StatusDescription)
+        Catch ex As WebException When TypeOf ex.InnerException Is Threading.ThreadAbortException
+            ' Mono wraps an abort of the calling thread in a WebException; the abort goes on as itself.
+            Threading.Thread.CurrentThread.Abort()
         End Try
 
         Dim fault As XElement = response...<fault>.FirstOrDefault()
