@@ -72,7 +72,12 @@ Public Module FaxService
                 File.WriteAllBytes(NextFile("reports", "report", ".xml"), body)
                 Reply(stream, "201 Created", "")
             ElseIf requestPath = endpoint Then
-                Dim response As XDocument = Dispatch(XDocument.Parse(Encoding.UTF8.GetString(body)))
+                Dim response As XDocument
+                Try
+                    response = Dispatch(XDocument.Parse(Encoding.UTF8.GetString(body)))
+                Catch ex As Exception
+                    response = Fault(23, ex.Message)
+                End Try
                 Reply(stream, "200 OK", response.Declaration.ToString() & response.ToString())
             Else
                 Reply(stream, "404 Not Found", "")
@@ -110,10 +115,11 @@ Public Module FaxService
                 uploads(params(0)).Write(data, 0, data.Length)
             Case "faxprinter.finishTransfer"
             Case "faxprinter.send_fax_from_encoded_upload"
-                Dim upload As New MemoryStream(uploads(params(0)).ToArray())
-                Using gzip As New GZipStream(upload, CompressionMode.Decompress), fax As FileStream = File.Create(NextFile("outbox", params(1), ".ps"))
+                Dim fax As New MemoryStream()
+                Using gzip As New GZipStream(New MemoryStream(uploads(params(0)).ToArray()), CompressionMode.Decompress)
                     gzip.CopyTo(fax)
                 End Using
+                File.WriteAllBytes(NextFile("outbox", params(1), ".ps"), fax.ToArray())
             Case Else
                 Return Fault(1, "unknown method " & method)
         End Select
