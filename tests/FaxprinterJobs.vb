@@ -101,7 +101,7 @@ Public Class FaxprinterJobs
         Call New Random().NextBytes(data)
         File.WriteAllBytes(ps, data)
         Dim log As String() = Run(ps, "frmMain:send:0501;frmProgress:cancel")
-        Assert.Contains("BOX Der Faxversand wurde abgebrochen.", log)
+        Assert.Equal({"BOX Der Faxversand wurde abgebrochen.", "EXIT"}, log.Skip(log.Length - 2))
         Assert.Empty(Outbox("0501"))
     End Sub
 
