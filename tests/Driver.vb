@@ -5,7 +5,8 @@ Imports System.Reflection
 ' and works its windows from a timer. Environment:
 '   FAXTEST_STEPS  steps "form:action[:value]...", split by ";": loginForm:ok:<user>:<password>,
 '                  loginForm:cancel, frmMain:send:<recipient>, frmMain:menu:<item>, frmMain:dblclick,
-'                  frmProgress:cancel. A step waits until its form is the top one.
+'                  frmProgress:cancel, frmProgress:wait (does nothing). A step waits until its form
+'                  is the top one.
 '   FAXTEST_LOGIN  "<user>:<password>", stored as the program's sign-in before the first start.
 '   FAXTEST_LOG    the file the run writes what it sees to: START and EXIT, each message box (BOX),
 '                  the login prompt (LOGIN) and the main window (MAIN) as a step finds them, and

@@ -20,9 +20,20 @@ Public Class FaxprinterJobs
         Return file
     End Function
 
-    ' Starts the program on a print job titled "Brief" and returns what the Driver saw.
+    ' Large enough that the upload still runs for a while after the progress window first moves.
+    Private Function LargeFile() As String
+        Dim ps As String = Path.Combine(services.NewFolder(), "large.ps")
+        Dim data(60000000) As Byte
+        Call New Random().NextBytes(data)
+        File.WriteAllBytes(ps, data)
+        Return ps
+    End Function
+
+    ' Starts the program on a print job titled "Brief" and returns what the Driver saw; meanwhile is
+    ' handed the log's path while the program runs.
     Private Function Run(ByVal ps As String, ByVal steps As String, Optional ByVal login As String = "anna:geheim",
-                         Optional ByVal home As String = Nothing, Optional ByVal port As Integer = 0, Optional ByVal runs As Integer = 1) As String()
+                         Optional ByVal home As String = Nothing, Optional ByVal port As Integer = 0, Optional ByVal runs As Integer = 1,
+                         Optional ByVal meanwhile As Action(Of String) = Nothing) As String()
         Dim log As String = Path.Combine(services.NewFolder(), "run.log")
         Dim start As New ProcessStartInfo("mono", String.Format("""{0}"" ""ps={1},doc=Brief""", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "FaxprinterTests.exe"), ps))
         start.UseShellExecute = False
@@ -33,6 +44,7 @@ Public Class FaxprinterJobs
         start.EnvironmentVariables("FAXTEST_LOG") = log
         If login IsNot Nothing Then start.EnvironmentVariables("FAXTEST_LOGIN") = login
         Using program As Process = Process.Start(start)
+            If meanwhile IsNot Nothing Then meanwhile(log)
             If Not program.WaitForExit(90000) Then program.Kill()
         End Using
         ' A restarted program goes on writing to the same log.
@@ -95,12 +107,7 @@ Public Class FaxprinterJobs
     End Sub
 
     <Fact> Public Sub F5_CancellingTheUploadSendsNothing()
-        ' Large enough that the upload still runs when the Driver clicks Cancel.
-        Dim ps As String = Path.Combine(services.NewFolder(), "large.ps")
-        Dim data(60000000) As Byte
-        Call New Random().NextBytes(data)
-        File.WriteAllBytes(ps, data)
-        Dim log As String() = Run(ps, "frmMain:send:0501;frmProgress:cancel")
+        Dim log As String() = Run(LargeFile(), "frmMain:send:0501;frmProgress:cancel")
         Assert.Equal({"BOX Der Faxversand wurde abgebrochen.", "EXIT"}, log.Skip(log.Length - 2))
         Assert.Empty(Outbox("0501"))
     End Sub
@@ -123,13 +130,28 @@ Public Class FaxprinterJobs
 
     <Fact> Public Sub F8_ACrashIsReportedAndEndsTheProgram()
         Dim reports As String = Path.Combine(services.Folder, "reports")
+        Dim fatal As String() = {"BOX Ein unerwarteter Fehler ist aufgetreten. Ein Fehlerbericht wurde gesendet; der Faxdrucker wird beendet.", "EXIT"}
         Dim log As String() = Run(PostScriptFile(1), "frmMain:dblclick")
-        Assert.Equal({"BOX Ein unerwarteter Fehler ist aufgetreten. Ein Fehlerbericht wurde gesendet; der Faxdrucker wird beendet.", "EXIT"}, log.Skip(3))
+        Assert.Equal(fatal, log.Skip(3))
         Dim report As XDocument = XDocument.Load(Directory.GetFiles(reports).Single())
         Assert.Equal("System.DivideByZeroException", report...<class>.Value)
         Assert.Equal(New DivideByZeroException().Message, report...<message>.Value)
         Assert.EndsWith(",doc=Brief", report...<arguments>.Elements().Last().Value)
         Assert.Equal("anna", report...<username>.Value)
+
+        ' An upload that breaks off, as the service goes away, ends the same way.
+        Dim port As Integer = services.Start("/dispatch.fcgi")
+        Dim service As Process = services.started.Last()
+        services.started.Remove(service)
+        log = Run(LargeFile(), "frmMain:send:0801;frmProgress:wait", port:=port, meanwhile:=
+            Sub(file)
+                For wait As Integer = 1 To 600
+                    If IO.File.Exists(file) AndAlso IO.File.ReadAllText(file).Contains("STEP frmProgress") Then Exit For
+                    Threading.Thread.Sleep(100)
+                Next
+                service.Kill()
+            End Sub)
+        Assert.Equal(fatal, log.Skip(log.Length - 2))
     End Sub
 
     <Fact> Public Sub F9_AServiceErrorIsShown()

@@ -4,11 +4,11 @@ Public Class Services
     Implements IDisposable
 
     Public ReadOnly Folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "faxtest-" & Guid.NewGuid().ToString("N"))).FullName
-    Private ReadOnly started As New List(Of Process)
+    Friend ReadOnly started As New List(Of Process)
     Public ReadOnly Port As Integer = Start("/dispatch.fcgi")
     Public ReadOnly BrokenPort As Integer = Start("/elsewhere")
 
-    Private Function Start(ByVal endpoint As String) As Integer
+    Friend Function Start(ByVal endpoint As String) As Integer
         Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         probe.Start()
         Dim port As Integer = CType(probe.LocalEndpoint, Net.IPEndPoint).Port

@@ -127,8 +127,6 @@ Public Class frmMain
 
         End If
 
-        session.startTransfer()
-
         Dim fstream As FileStream = File.Open(gzPath, FileMode.Open)
         Dim file_size As Integer = fstream.Length
 
@@ -139,6 +137,7 @@ Public Class frmMain
 
         updateProgress(5)
         Try
+            session.startTransfer()
             Do
                 bytes_read = fstream.Read(buf, 0, buf.Length)
                 bytes_sent += bytes_read
@@ -152,6 +151,9 @@ Public Class frmMain
             progressFinished()
         Catch x As ThreadAbortException
             progressCanceled()
+        Catch x As Exception
+            ' Only the GUI thread's exceptions reach My.Application's UnhandledException handler.
+            BeginInvoke(New simpleDelegate(Sub() My.Application.MyApplication_UnhandledException(Me, New Microsoft.VisualBasic.ApplicationServices.UnhandledExceptionEventArgs(True, x))))
         End Try
     End Sub
 
