@@ -16,6 +16,7 @@ Public Class frmMain
         Dim gzStream As System.IO.Compression.GZipStream
         Dim inputStream As FileStream = File.Open(ps.path, FileMode.Open)
         gzPath = FileIO.SpecialDirectories.Temp & "\" + Guid.NewGuid().ToString() + ".ps.gz"
+        My.Application.managedFiles.Add(gzPath)
         Dim outputStream As FileStream = File.Open(gzPath, FileMode.CreateNew, FileAccess.ReadWrite)
 
         gzStream = New System.IO.Compression.GZipStream(outputStream, System.IO.Compression.CompressionMode.Compress)
@@ -154,6 +155,8 @@ Public Class frmMain
         Catch x As Exception
             ' Only the GUI thread's exceptions reach My.Application's UnhandledException handler.
             BeginInvoke(New simpleDelegate(Sub() My.Application.MyApplication_UnhandledException(Me, New Microsoft.VisualBasic.ApplicationServices.UnhandledExceptionEventArgs(True, x))))
+        Finally
+            fstream.Close()
         End Try
     End Sub
 
