@@ -68,6 +68,7 @@ Public Class frmMain
                 Case DialogResult.Cancel
                     MsgBox(String.Format(My.Resources.Localizable.InitialAuthenticationCancelled, My.Application.Info.CompanyName), MsgBoxStyle.Information + MsgBoxStyle.OkOnly, My.Resources.Localizable.ApplicationTitle)
                     Me.Close()
+                    Exit Sub
 
                 Case DialogResult.OK
                     username = loginForm.username.Text
