@@ -109,7 +109,7 @@ Public Class frmMain
         End If
  
         Dim recentRecipients As String = My.Settings().MRURecipients
-        Dim recipientList As String() = recentRecipients.Split(":")
+        Dim recipientList As String() = recentRecipients.Split(":".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
         For Each recipient As String In recipientList
             recipientBox.Items.Add(recipient)
         Next
