@@ -73,6 +73,7 @@ Class UnhandledExceptionHandler
             writer2.Close()
 
             Dim webResponse As System.Net.HttpWebResponse = DirectCast(webRequest.GetResponse(), System.Net.HttpWebResponse)
+            webResponse.Close()
 
 
 #End If
