@@ -35,12 +35,18 @@ Public Class PostInstallJobs
         Assert.Null(Registry.LocalMachine.OpenSubKey(Uninstall & "\FaxOld"))
     End Sub
 
-    <Fact> Public Sub P2_CopiesTheNewProgramOverTheOld()
+    ' Puts new-gui.exe and gui.exe in the program's folder and returns gui.exe's path.
+    Private Function OldProgram() As String
         Dim folder As String = Path.GetDirectoryName(If(Reflection.Assembly.GetEntryAssembly(), GetType(modMain).Assembly).Location)
         File.WriteAllText(Path.Combine(folder, "new-gui.exe"), "new")
         File.WriteAllText(Path.Combine(folder, "gui.exe"), "old")
+        Return Path.Combine(folder, "gui.exe")
+    End Function
+
+    <Fact> Public Sub P2_CopiesTheNewProgramOverTheOld()
+        Dim gui As String = OldProgram()
         Run(AddressOf modMain.Main)
-        Assert.Equal("new", File.ReadAllText(Path.Combine(folder, "gui.exe")))
+        Assert.Equal("new", File.ReadAllText(gui))
     End Sub
 
     <Fact> Public Sub P3_RemovesTheVendorsUninstallEntriesOnly()
@@ -53,7 +59,16 @@ Public Class PostInstallJobs
     End Sub
 
     <Fact> Public Sub P4_AnElevatedRunDoesNoWork()
-        Assert.Equal({"BOX Doing no work, because an argument was specified, so we assume that we are elevated.", "BOX -E"},
-                     Run(Sub(args) modMain.ElevateUnlessElevated({"-E"})))
+        Dim boxes As String() = {"BOX Doing no work, because an argument was specified, so we assume that we are elevated.", "BOX -E"}
+        Assert.Equal(boxes, Run(Sub(args) modMain.ElevateUnlessElevated({"-E"})))
+
+        ' A copy over gui.exe that is refused is such a step.
+        Dim gui As String = OldProgram()
+        Process.Start("chattr", "+i " & gui).WaitForExit()
+        Try
+            Assert.Equal(boxes, Run(Sub(args) modMain.Main({"-E"})))
+        Finally
+            Process.Start("chattr", "-i " & gui).WaitForExit()
+        End Try
     End Sub
 End Class

@@ -33,6 +33,8 @@ Public Class modMain
                 ' This run still goes on to the registry step. The elevated copy repeats every
                 ' step from the start.
                 ElevateUnlessElevated(sArgs)
+            Catch ex As UnauthorizedAccessException
+                ElevateUnlessElevated(sArgs)
             End Try
         End If
 
