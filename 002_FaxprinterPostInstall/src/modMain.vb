@@ -56,7 +56,9 @@ Public Class modMain
                     End If
                 End If
             Next
+            rkSubRegistryKey.Close()
         Next
+        rkRegistryKey.Close()
 
         If delList.Count > 0 Then
             Try
@@ -65,6 +67,7 @@ Public Class modMain
                 For Each subKeysToDelete In delList
                     rkRegistryKey.DeleteSubKey(subKeysToDelete)
                 Next
+                rkRegistryKey.Close()
             Catch ex As SecurityException
                 ElevateUnlessElevated(sArgs)
             End Try
