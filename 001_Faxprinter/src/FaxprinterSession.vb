@@ -12,10 +12,10 @@ Public Class FaxprinterSession
             Dim clonedSessionId As String = proxy.Authenticate(username, passwordHash).Clone()
             sessionId = clonedSessionId
             Return True
-        Catch FaultException As CookComputing.XmlRpc.XmlRpcServerException
-            MsgBox(String.Format(My.Resources.Localizable.RemoteError, CType(FaultException, Exception).Message), MsgBoxStyle.Critical, My.Resources.Localizable.ApplicationTitle)
-        Catch XmlRPCException As CookComputing.XmlRpc.XmlRpcFaultException
-            Select Case XmlRPCException.FaultCode
+        Catch ServerException As CookComputing.XmlRpc.XmlRpcServerException
+            MsgBox(String.Format(My.Resources.Localizable.RemoteError, CType(ServerException, Exception).Message), MsgBoxStyle.Critical, My.Resources.Localizable.ApplicationTitle)
+        Catch FaultException As CookComputing.XmlRpc.XmlRpcFaultException
+            Select Case FaultException.FaultCode
                 Case 20
                     reason = My.Resources.Localizable.AuthenticationFailed
                     Exit Select
@@ -23,7 +23,7 @@ Public Class FaxprinterSession
                     reason = My.Resources.Localizable.ServiceNotActive
                     Exit Select
                 Case Else
-                    Throw XmlRPCException
+                    Throw FaultException
             End Select
         End Try
 
