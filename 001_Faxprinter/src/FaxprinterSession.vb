@@ -9,11 +9,10 @@ Public Class FaxprinterSession
         Dim proxy As FaxprinterProxy = New FaxprinterProxy()
 
         Try
-            Dim clonedSessionId As String = proxy.Authenticate(username, passwordHash).Clone()
-            sessionId = clonedSessionId
+            sessionId = proxy.Authenticate(username, passwordHash)
             Return True
         Catch ServerException As CookComputing.XmlRpc.XmlRpcServerException
-            MsgBox(String.Format(My.Resources.Localizable.RemoteError, CType(ServerException, Exception).Message), MsgBoxStyle.Critical, My.Resources.Localizable.ApplicationTitle)
+            MsgBox(String.Format(My.Resources.Localizable.RemoteError, ServerException.Message), MsgBoxStyle.Critical, My.Resources.Localizable.ApplicationTitle)
         Catch FaultException As CookComputing.XmlRpc.XmlRpcFaultException
             Select Case FaultException.FaultCode
                 Case 20
@@ -69,7 +68,6 @@ Public Class FaxprinterSession
 
     Public Shared Function MD5HexDigest(ByVal from As String) As String
         Dim md5Provider As New MD5CryptoServiceProvider()
-        Dim result As String
 
         Dim hash As Byte() = md5Provider.ComputeHash(Text.Encoding.Default.GetBytes(from))
         Dim hashAsHex As New Text.StringBuilder(32)
@@ -82,9 +80,7 @@ Public Class FaxprinterSession
             hashAsHex.Append(Convert.ToString(hash(i), 16))
         Next
 
-        result = hashAsHex.ToString()
-
-        Return result
+        Return hashAsHex.ToString()
     End Function
 
 End Class
