@@ -22,7 +22,7 @@ Public Class frmMain
         gzStream = New System.IO.Compression.GZipStream(outputStream, System.IO.Compression.CompressionMode.Compress)
 
         Dim bufSize As Integer = 4096
-        If inputStream.Length < 4096 Then bufSize = inputStream.Length
+        If inputStream.Length < bufSize Then bufSize = inputStream.Length
 
         Dim buf(bufSize) As Byte
         Dim read As Integer
@@ -95,8 +95,7 @@ Public Class frmMain
 
             ' build label text
             Dim labelText As String = ""
-            Dim pages = ps.pages
-            If pages = 1 Then
+            If ps.pages = 1 Then
                 labelText = My.Resources.Localizable.Page1
             Else
                 labelText = My.Resources.Localizable.PageN
