@@ -68,9 +68,9 @@ Class UnhandledExceptionHandler
             webRequest.Accept = "application/xml"
             webRequest.ContentType = "text/xml"
 
-            Dim writer2 = New System.IO.StreamWriter(webRequest.GetRequestStream())
-            writer2.Write(xml_string)
-            writer2.Close()
+            Dim requestWriter = New System.IO.StreamWriter(webRequest.GetRequestStream())
+            requestWriter.Write(xml_string)
+            requestWriter.Close()
 
             Dim webResponse As System.Net.HttpWebResponse = DirectCast(webRequest.GetResponse(), System.Net.HttpWebResponse)
             webResponse.Close()
