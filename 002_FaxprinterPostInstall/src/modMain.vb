@@ -63,9 +63,9 @@ Public Class modMain
         If delList.Count > 0 Then
             Try
                 rkRegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Uninstall", True)
-                Dim subKeysToDelete As String
-                For Each subKeysToDelete In delList
-                    rkRegistryKey.DeleteSubKey(subKeysToDelete)
+                Dim subKeyToDelete As String
+                For Each subKeyToDelete In delList
+                    rkRegistryKey.DeleteSubKey(subKeyToDelete)
                 Next
                 rkRegistryKey.Close()
             Catch ex As SecurityException
