@@ -1,5 +1,5 @@
-' Faxprinter's jobs (F1 to F9 of JOBS.md), each run as the printer port starts the program, with the
-' Driver as its user and the fax service stand-in behind http_proxy.
+' Faxprinter's jobs, each run as the printer port starts the program, with the Driver as its user
+' and the fax service stand-in behind http_proxy.
 Public Class FaxprinterJobs
     Implements IClassFixture(Of Services)
 
@@ -59,7 +59,7 @@ Public Class FaxprinterJobs
         Return Directory.GetFiles(Path.Combine(services.Folder, "outbox"), recipient & ".*")
     End Function
 
-    <Fact> Public Sub F1_OpeningAPrintJobShowsTitleAndPageCount()
+    <Fact> Public Sub OpeningAPrintJobShowsTitleAndPageCount()
         Dim title As String = "MAIN Dokument „Brief" & ChrW(&H201C)
         Assert.Contains(title & ", 2 Seiten|", Run(PostScriptFile(2), ""))
         Assert.Contains(title & ", 1 Seite|", Run(PostScriptFile(1), ""))
@@ -68,7 +68,7 @@ Public Class FaxprinterJobs
         Assert.Equal({"START", "BOX Aufruf: Faxprinter.exe ps=<PostScript-Datei>,doc=<Dokumenttitel>", "EXIT"}, missing)
     End Sub
 
-    <Fact> Public Sub F2_FirstSignInAsksUntilTheCredentialsAreRight()
+    <Fact> Public Sub FirstSignInAsksUntilTheCredentialsAreRight()
         Dim home As String = services.NewFolder()
         Dim log As String() = Run(PostScriptFile(1), "loginForm:ok:anna:falsch;loginForm:ok:anna:geheim", Nothing, home)
         Assert.Equal({"LOGIN Bitte melden Sie sich mit Ihren Zugangsdaten an.", "LOGIN Benutzername oder Passwort ist falsch."}, log.Where(Function(line) line.StartsWith("LOGIN ")))
@@ -83,7 +83,7 @@ Public Class FaxprinterJobs
         Assert.Equal("EXIT", log(4))
     End Sub
 
-    <Fact> Public Sub F3_SendingUploadsThePostScriptForTheRecipient()
+    <Fact> Public Sub SendingUploadsThePostScriptForTheRecipient()
         Dim ps As String = PostScriptFile(2)
         Dim bytes As Byte() = File.ReadAllBytes(ps)
         Dim sent As Integer = Directory.GetFiles(Path.Combine(services.Folder, "outbox")).Length
@@ -95,7 +95,7 @@ Public Class FaxprinterJobs
         Assert.False(File.Exists(ps))
     End Sub
 
-    <Fact> Public Sub F4_RefusedStoredSignInAsksAgainOnSend()
+    <Fact> Public Sub RefusedStoredSignInAsksAgainOnSend()
         Dim log As String() = Run(PostScriptFile(1), "frmMain:send:0401;loginForm:ok:anna:geheim", "anna:alt")
         Assert.Contains("LOGIN Benutzername oder Passwort ist falsch.", log)
         Assert.Single(Outbox("0401"))
@@ -106,13 +106,13 @@ Public Class FaxprinterJobs
         Assert.Empty(Outbox("0402"))
     End Sub
 
-    <Fact> Public Sub F5_CancellingTheUploadSendsNothing()
+    <Fact> Public Sub CancellingTheUploadSendsNothing()
         Dim log As String() = Run(LargeFile(), "frmMain:send:0501;frmProgress:cancel")
         Assert.Equal({"BOX Der Faxversand wurde abgebrochen.", "EXIT"}, log.Skip(log.Length - 2))
         Assert.Empty(Outbox("0501"))
     End Sub
 
-    <Fact> Public Sub F6_RecentRecipientsComeBackAndCanBeCleared()
+    <Fact> Public Sub RecentRecipientsComeBackAndCanBeCleared()
         Dim home As String = services.NewFolder()
         Run(PostScriptFile(1), "frmMain:send:0601", home:=home)
         Dim log As String() = Run(PostScriptFile(1), "frmMain:menu:clearMRUmenuitem", home:=home)
@@ -121,14 +121,14 @@ Public Class FaxprinterJobs
         Assert.EndsWith("|", Run(PostScriptFile(1), "", home:=home)(1))
     End Sub
 
-    <Fact> Public Sub F7_ChangingSignInDataRestartsIntoTheSignIn()
+    <Fact> Public Sub ChangingSignInDataRestartsIntoTheSignIn()
         ' After the sign-in the restarted program goes on with the same print job.
         Dim log As String() = Run(PostScriptFile(1), "frmMain:menu:AnmeldedatenÄndernToolStripMenuItem;loginForm:ok:anna:geheim", runs:=2)
         Assert.Equal({"START", "MAIN", "STEP", "EXIT", "START", "LOGIN Bitte melden Sie sich mit Ihren Zugangsdaten an.", "STEP", "MAIN", "EXIT"},
                      log.Select(Function(line) If(line.StartsWith("LOGIN"), line, line.Split(" "c)(0))))
     End Sub
 
-    <Fact> Public Sub F8_ACrashIsReportedAndEndsTheProgram()
+    <Fact> Public Sub ACrashIsReportedAndEndsTheProgram()
         Dim reports As String = Path.Combine(services.Folder, "reports")
         Dim fatal As String() = {"BOX Ein unerwarteter Fehler ist aufgetreten. Ein Fehlerbericht wurde gesendet; der Faxdrucker wird beendet.", "EXIT"}
         Dim log As String() = Run(PostScriptFile(1), "frmMain:dblclick")
@@ -154,7 +154,7 @@ Public Class FaxprinterJobs
         Assert.Equal(fatal, log.Skip(log.Length - 2))
     End Sub
 
-    <Fact> Public Sub F9_AServiceErrorIsShown()
+    <Fact> Public Sub AServiceErrorIsShown()
         Dim log As String() = Run(PostScriptFile(1), "frmMain:send:0901;loginForm:cancel", port:=services.BrokenPort)
         Assert.Contains("BOX Der Faxdienst meldet einen Fehler: Not Found", log)
     End Sub

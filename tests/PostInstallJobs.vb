@@ -1,8 +1,8 @@
 Imports FaxprinterPostInstall
 Imports Microsoft.Win32
 
-' FaxprinterPostInstall's jobs (P1 to P4 of JOBS.md), run through modMain in this process. WMI is the
-' stand-in's printer list; the registry is Mono's own.
+' FaxprinterPostInstall's jobs, run through modMain in this process. WMI is the stand-in's printer
+' list; the registry is Mono's own.
 Public Class PostInstallJobs
 
     Private Const Uninstall As String = "Software\Microsoft\Windows\CurrentVersion\Uninstall"
@@ -22,13 +22,13 @@ Public Class PostInstallJobs
         Return File.ReadAllLines(Driver.log)
     End Function
 
-    <Fact> Public Sub P1_RemovesExactlyTheOldFaxPrinters()
+    <Fact> Public Sub RemovesExactlyTheOldFaxPrinters()
         File.WriteAllLines(printers, {"Alvilio Fax-Drucker", "alvilio faxdrucker", "Laser", "Alvilio Faxdrucker"})
         Assert.Empty(Run(AddressOf modMain.Main))
         Assert.Equal({"alvilio faxdrucker", "Laser"}, File.ReadAllLines(printers))
     End Sub
 
-    <Fact> Public Sub P1_AFailingQueryIsShownAndTheOtherStepsRun()
+    <Fact> Public Sub AFailingQueryIsShownAndTheOtherStepsRun()
         File.Delete(printers)
         Registry.LocalMachine.CreateSubKey(Uninstall & "\FaxOld").SetValue("URLInfoAbout", "http://www.printvendor.example")
         Assert.Equal({"BOX Could not find file """ & printers & """"}, Run(AddressOf modMain.Main))
@@ -43,13 +43,13 @@ Public Class PostInstallJobs
         Return Path.Combine(folder, "gui.exe")
     End Function
 
-    <Fact> Public Sub P2_CopiesTheNewProgramOverTheOld()
+    <Fact> Public Sub CopiesTheNewProgramOverTheOld()
         Dim gui As String = OldProgram()
         Run(AddressOf modMain.Main)
         Assert.Equal("new", File.ReadAllText(gui))
     End Sub
 
-    <Fact> Public Sub P3_RemovesTheVendorsUninstallEntriesOnly()
+    <Fact> Public Sub RemovesTheVendorsUninstallEntriesOnly()
         Registry.LocalMachine.CreateSubKey(Uninstall & "\FaxOld").SetValue("URLInfoAbout", "http://www.printvendor.example")
         Registry.LocalMachine.CreateSubKey(Uninstall & "\Other").SetValue("URLInfoAbout", "http://www.other.example")
         Run(AddressOf modMain.Main)
@@ -58,7 +58,7 @@ Public Class PostInstallJobs
         Registry.LocalMachine.DeleteSubKey(Uninstall & "\Other")
     End Sub
 
-    <Fact> Public Sub P4_AnElevatedRunDoesNoWork()
+    <Fact> Public Sub AnElevatedRunDoesNoWork()
         Dim boxes As String() = {"BOX Doing no work, because an argument was specified, so we assume that we are elevated.", "BOX -E"}
         Assert.Equal(boxes, Run(Sub(args) modMain.ElevateUnlessElevated({"-E"})))
 
